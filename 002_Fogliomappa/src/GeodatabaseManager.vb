@@ -1,0 +1,65 @@
+Imports System.Data
+Imports System.IO
+
+Public Class GeodatabaseManager
+
+    ''' <summary>
+    ''' METODO FONDAMENTALE AGGIORNATO: Legge il file comuni_italia_principali.csv
+    ''' e restituisce sia il nome ufficiale del comune che le sue precise vaste coordinate geografiche (bounding box)
+    ''' direttamente integrate sul file CSV senza la necessità di connessione web o di SDF a tappa esterni.
+    ''' </summary>
+    Public Async Function GetComuniItalianiAsync() As Task(Of List(Of ComuneData))
+        ' The CSV must sit beside the executable. If it is missing, StreamReader throws and the
+        ' exception reaches the awaiting caller.
+        Dim baseDir As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim percorsoCSV As String = Path.Combine(baseDir, "comuni_italia_principali.csv")
+
+        Dim tempList As New List(Of ComuneData)
+
+        ' Usiamo un breve ritardo per dare respiro al thread della UI in Windows Forms
+        Await Task.Delay(100)
+
+        Using sr As New IO.StreamReader(percorsoCSV)
+            Dim firstLine As Boolean = True
+            Dim currentLine As String = sr.ReadLine()
+
+            While currentLine IsNot Nothing
+                ' The first line is treated as a header and is always skipped, even if it holds
+                ' data.
+                If firstLine Then
+                    firstLine = False
+                    currentLine = sr.ReadLine()
+                    Continue While
+                End If
+
+                If Not String.IsNullOrWhiteSpace(currentLine) Then
+                    ' Fields are split on semicolons with no quote handling. Column order is name,
+                    ' Belfiore, min lat, max lat, min lon, max lon. Rows under six fields are
+                    ' dropped silently. CDbl follows the current culture, and one unparsable
+                    ' coordinate aborts the whole load.
+                    Dim campi As String() = currentLine.Split(";"c)
+                    ' Verifichiamo di avere almeno le 6 colonne (Nome, Belfiore, latmin, latmax, lonmin, lonmax)
+                    If campi.Length >= 6 Then
+                        ' Creiamo l'oggetto ListViewItem per la UI ma raccogliamo i dati nella lista
+                        Dim lvi As ListViewItem = New ListViewItem(campi(0).Trim())
+
+                        ' Ipotizzando un formato standard per latitudini e longitudini (punto decimale negli oggetti con . )
+                        tempList.Add(New ComuneData With {
+                        .Nome = campi(0).Trim(),
+                        .CodiceBelfiore = campi(1).Trim(),
+                        .LatMin = CDbl(campi(2).Trim()),
+                        .LngMin = CDbl(campi(4).Trim()),
+                        .LatMax = CDbl(campi(3).Trim()),
+                        .LngMax = CDbl(campi(5).Trim())
+                    })
+                    End If
+                End If
+                currentLine = sr.ReadLine()
+            End While
+        End Using
+
+        ' Torniamo la lista completa ordinata per nome come snapshot atomico sicuro
+        Return tempList.OrderBy(Function(c) c.Nome).ToList()
+    End Function
+
+End Class
