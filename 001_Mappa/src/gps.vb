@@ -209,3 +209,30 @@ Public Class GpxConverter
     End Sub
 
 End Class
+
+''' <summary>
+''' GeoJSON FeatureCollection scritta da ConvertGpxToJsonWithMarkers.
+''' </summary>
+Public Class GMapDataOutput
+    Public Property type As String = "FeatureCollection"
+    Public Property features As New List(Of GMapFeature)
+End Class
+
+Public Class GMapFeature
+    Public Property type As String = "Feature"
+    Public Property geometry As GMapGeometry
+    Public Property properties As GMapProperties
+End Class
+
+''' <summary>
+''' coordinates: [lon, lat] per un punto, una lista di [lon, lat] per una linea.
+''' </summary>
+Public Class GMapGeometry
+    Public Property type As String
+    Public Property coordinates As Object
+End Class
+
+Public Class GMapProperties
+    Public Property name As String
+    Public Property description As String
+End Class

@@ -9,6 +9,10 @@ Module import
     Public Property Stirng As Object
     Public posx As New PointLatLng
     Public PERCORSO0 As String
+    ' Cartella in cui si cercano le immagini dei poligoni con texture.
+    Public qpath As String
+    ' True: i poligoni con texture importati hanno il bordo.
+    Public margine As Boolean
     ''' <summary>
     ''' Replaces the "mioOverlay" overlay with the markers, routes and polygons read from a
     ''' MapDataExport file, then zooms to cover all loaded points. A missing file or a parse error
@@ -168,3 +172,38 @@ Module import
     End Sub
 
 End Module
+
+''' <summary>
+''' Dati della mappa salvati in JSON: marker, percorsi e poligoni.
+''' </summary>
+Public Class MapDataExport
+    Public Property Markers As List(Of MarkerData)
+    Public Property Routes As List(Of RouteData)
+    Public Property Polygons As List(Of PolygonData)
+End Class
+
+Public Class MarkerData
+    Public Property Lat As Double
+    Public Property Lng As Double
+    Public Property Type As String
+    Public Property Title As String
+End Class
+
+Public Class RouteData
+    Public Property Name As String
+    Public Property Points As List(Of PointData)
+End Class
+
+''' <summary>
+''' TAGU: "COLORE" o vuoto per un poligono a tinta unita, altrimenti il percorso dell'immagine.
+''' </summary>
+Public Class PolygonData
+    Public Property Name As String
+    Public Property TAGU As String
+    Public Property Points As List(Of PointData)
+End Class
+
+Public Class PointData
+    Public Property Lat As Double
+    Public Property Lng As Double
+End Class

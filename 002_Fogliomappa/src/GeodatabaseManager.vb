@@ -63,3 +63,15 @@ Public Class GeodatabaseManager
     End Function
 
 End Class
+
+''' <summary>
+''' Un comune con il suo codice Belfiore e il riquadro geografico in gradi.
+''' </summary>
+Public Class ComuneData
+    Public Property Nome As String
+    Public Property CodiceBelfiore As String
+    Public Property LatMin As Double
+    Public Property LngMin As Double
+    Public Property LatMax As Double
+    Public Property LngMax As Double
+End Class

@@ -1,0 +1,39 @@
+' Sostituto (stand-in) di GMap.NET, che nessun registro di pacchetti serve qui: il segnaposto a
+' spillo, solo i membri e i tipi che il progetto chiama.
+Imports System.Drawing
+
+Namespace GMap.NET.WindowsForms.Markers
+
+    ''' <summary>
+    ''' Il nome dà il colore dello spillo: la parte prima di "_".
+    ''' </summary>
+    Public Enum GMarkerGoogleType
+        red
+        red_pushpin
+    End Enum
+
+    ''' <summary>
+    ''' Spillo con la punta sulla sua posizione.
+    ''' </summary>
+    Public Class GMarkerGoogle
+        Inherits GMapMarker
+
+        Private ReadOnly _colore As Color
+
+        Public Sub New(p As PointLatLng, tipo As GMarkerGoogleType)
+            MyBase.New(p)
+            _colore = Color.FromName(tipo.ToString().Split("_"c)(0))
+            Size = New Size(20, 32)
+            Scarto = New Size(-10, -32)
+        End Sub
+
+        Public Overrides Sub OnRender(g As Graphics)
+            Using pennello As New SolidBrush(_colore)
+                g.FillPolygon(pennello, {New Point(-7, -18), New Point(7, -18), New Point(0, 0)})
+                g.FillEllipse(pennello, -10, -32, 20, 20)
+            End Using
+            g.FillEllipse(Brushes.White, -4, -26, 8, 8)
+        End Sub
+    End Class
+
+End Namespace
