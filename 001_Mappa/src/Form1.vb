@@ -193,4 +193,190 @@ Partial Public Class Form1
     Friend WithEvents AttivaSpostaSottoPoligonoToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents AttivaMarginiPoligoniToolStripMenuItem As ToolStripMenuItem
 
+    'NOTA: la procedura che segue è richiesta da Progettazione Windows Form
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.GMapControl1 = New GMap.NET.WindowsForms.GMapControl()
+        Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
+        Me.FileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.FileJSON = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem16 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ImportaFileGPXKMLToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ImportaFileGPXJSONToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.EsportaKMLGoogleMyMapsToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem17 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.EsciToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ModificaToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.AttivaMarginiPoligoniToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.InfoToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.Licenza_pro = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ApriGuidaCmd = New System.Windows.Forms.ToolStripMenuItem()
+        Me.Panel1 = New System.Windows.Forms.Panel()
+        Me.TextBox6 = New System.Windows.Forms.TextBox()
+        Me.TextBox2 = New System.Windows.Forms.TextBox()
+        Me.TextBox3 = New System.Windows.Forms.TextBox()
+        Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
+        Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog()
+        Me.MenuStrip1.SuspendLayout()
+        Me.Panel1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'GMapControl1: Roma al centro, con l'Italia intera in vista
+        '
+        Me.GMapControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GMapControl1.Name = "GMapControl1"
+        Me.GMapControl1.Position = New GMap.NET.PointLatLng(41.9028, 12.4964)
+        Me.GMapControl1.Zoom = 5
+        '
+        'MenuStrip1
+        '
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.ModificaToolStripMenuItem, Me.InfoToolStripMenuItem1})
+        Me.MenuStrip1.Name = "MenuStrip1"
+        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileJSON, Me.ToolStripMenuItem16, Me.ImportaFileGPXKMLToolStripMenuItem, Me.ImportaFileGPXJSONToolStripMenuItem, Me.EsportaKMLGoogleMyMapsToolStripMenuItem, Me.ToolStripMenuItem17, Me.EsciToolStripMenuItem})
+        Me.FileToolStripMenuItem.Text = "File"
+        Me.FileJSON.Text = "Apri dati mappa (JSON)..."
+        Me.ToolStripMenuItem16.Text = "Importa GeoJSON..."
+        Me.ImportaFileGPXKMLToolStripMenuItem.Text = "Converti file GPX in KML..."
+        Me.ImportaFileGPXJSONToolStripMenuItem.Text = "Importa file GPX (GeoJSON)..."
+        Me.EsportaKMLGoogleMyMapsToolStripMenuItem.Text = "Esporta KML per Google My Maps..."
+        Me.ToolStripMenuItem17.Text = "Esporta DXF..."
+        Me.EsciToolStripMenuItem.Text = "Esci"
+        Me.ModificaToolStripMenuItem.DropDownItems.Add(Me.AttivaMarginiPoligoniToolStripMenuItem)
+        Me.ModificaToolStripMenuItem.Text = "Modifica"
+        Me.AttivaMarginiPoligoniToolStripMenuItem.CheckOnClick = True
+        Me.AttivaMarginiPoligoniToolStripMenuItem.Text = "Attiva margini poligoni"
+        Me.InfoToolStripMenuItem1.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Licenza_pro, Me.ApriGuidaCmd})
+        Me.InfoToolStripMenuItem1.Text = "Info"
+        Me.Licenza_pro.Text = "Licenza"
+        Me.ApriGuidaCmd.Text = "Guida ai comandi"
+        '
+        'Panel1: coppia "lat,lon" in TextBox6, Gauss-Boaga in TextBox2 e TextBox3
+        '
+        Me.Panel1.Controls.AddRange(New System.Windows.Forms.Control() {Me.TextBox6, Me.TextBox2, Me.TextBox3})
+        Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.Panel1.Name = "Panel1"
+        Me.Panel1.Size = New System.Drawing.Size(1000, 32)
+        Me.TextBox6.Location = New System.Drawing.Point(8, 6)
+        Me.TextBox6.Name = "TextBox6"
+        Me.TextBox6.Size = New System.Drawing.Size(220, 20)
+        Me.TextBox2.Location = New System.Drawing.Point(240, 6)
+        Me.TextBox2.Name = "TextBox2"
+        Me.TextBox2.ReadOnly = True
+        Me.TextBox2.Size = New System.Drawing.Size(220, 20)
+        Me.TextBox3.Location = New System.Drawing.Point(470, 6)
+        Me.TextBox3.Name = "TextBox3"
+        Me.TextBox3.ReadOnly = True
+        Me.TextBox3.Size = New System.Drawing.Size(220, 20)
+        '
+        'Form1
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(1000, 700)
+        Me.Controls.Add(Me.GMapControl1)
+        Me.Controls.Add(Me.Panel1)
+        Me.Controls.Add(Me.MenuStrip1)
+        Me.MainMenuStrip = Me.MenuStrip1
+        Me.Name = "Form1"
+        Me.Text = "Mappa"
+        Me.MenuStrip1.ResumeLayout(False)
+        Me.MenuStrip1.PerformLayout()
+        Me.Panel1.ResumeLayout(False)
+        Me.Panel1.PerformLayout()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+
+    Private Const FiltroDatiJson As String = "File JSON (*.json)|*.json"
+    Private Const FiltroGeoJson As String = "File GeoJSON (*.geojson;*.json)|*.geojson;*.json"
+    Private Const FiltroGpx As String = "File GPX (*.gpx)|*.gpx"
+    Private Const FiltroKml As String = "File KML (*.kml)|*.kml"
+
+    ''' <summary>
+    ''' Chiede un file con la finestra data: Nothing se l'utente annulla.
+    ''' </summary>
+    Private Function ScegliFile(finestra As FileDialog, filtro As String) As String
+        finestra.Filter = filtro
+        finestra.FileName = ""
+        Return If(finestra.ShowDialog(Me) = DialogResult.OK, finestra.FileName, Nothing)
+    End Function
+
+    ' Porta il GeoJSON sulla mappa e la centra sull'ultima coordinata letta.
+    Private Sub MostraGeoJSON(fileJson As String)
+        ImportaDaGeoJSON(fileJson, GMapControl1)
+        GMapControl1.Position = posx
+    End Sub
+
+    Private Sub FileJSON_Click(sender As Object, e As EventArgs) Handles FileJSON.Click
+        Dim fileJson = ScegliFile(OpenFileDialog1, FiltroDatiJson)
+        If fileJson Is Nothing Then Return
+        ' Le immagini dei poligoni con texture si cercano nella cartella del file.
+        qpath = IO.Path.GetDirectoryName(fileJson)
+        Try
+            ImportaEDisegnaDatiMappa(fileJson, GMapControl1)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+    End Sub
+
+    Private Sub ToolStripMenuItem16_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem16.Click
+        Dim fileJson = ScegliFile(OpenFileDialog1, FiltroGeoJson)
+        If fileJson IsNot Nothing Then MostraGeoJSON(fileJson)
+    End Sub
+
+    ''' <summary>
+    ''' Chiede il file da leggere e quello da scrivere, poi converte. Restituisce il file scritto, o
+    ''' Nothing se l'utente annulla.
+    ''' </summary>
+    Private Function Converti(filtroDa As String, filtroA As String, conversione As Action(Of String, String)) As String
+        Dim fileDa = ScegliFile(OpenFileDialog1, filtroDa)
+        Dim fileA = If(fileDa Is Nothing, Nothing, ScegliFile(SaveFileDialog1, filtroA))
+        If fileA IsNot Nothing Then conversione(fileDa, fileA)
+        Return fileA
+    End Function
+
+    Private Sub ImportaFileGPXKMLToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportaFileGPXKMLToolStripMenuItem.Click
+        Converti(FiltroGpx, FiltroKml, AddressOf convertgps)
+    End Sub
+
+    Private Sub ImportaFileGPXJSONToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ImportaFileGPXJSONToolStripMenuItem.Click
+        Dim fileJson = Converti(FiltroGpx, FiltroGeoJson,
+                                Sub(fileGpx, fileScritto)
+                                    Try
+                                        GpxConverter.ConvertGpxToJsonWithMarkers(fileGpx, fileScritto)
+                                    Catch
+                                        ' Il convertitore ha già mostrato l'errore e lasciato sifatto a False.
+                                    End Try
+                                End Sub)
+        If fileJson IsNot Nothing AndAlso sifatto Then MostraGeoJSON(fileJson)
+    End Sub
+
+    Private Sub EsportaKMLGoogleMyMapsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EsportaKMLGoogleMyMapsToolStripMenuItem.Click
+        Converti(FiltroDatiJson, FiltroKml, AddressOf ConvertJsonToKml)
+    End Sub
+
+    Private Sub ToolStripMenuItem17_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem17.Click
+        Converti(FiltroGeoJson, "File DXF (*.dxf)|*.dxf", AddressOf dxf_converti)
+    End Sub
+
+    Private Sub EsciToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles EsciToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
+    Private Sub AttivaMarginiPoligoniToolStripMenuItem_CheckedChanged(sender As Object, e As EventArgs) Handles AttivaMarginiPoligoniToolStripMenuItem.CheckedChanged
+        margine = AttivaMarginiPoligoniToolStripMenuItem.Checked
+    End Sub
+
+    Private Sub Licenza_pro_Click(sender As Object, e As EventArgs) Handles Licenza_pro.Click
+        lice.Show()
+    End Sub
+
+    Private Sub ApriGuidaCmd_Click(sender As Object, e As EventArgs) Handles ApriGuidaCmd.Click
+        guida_speciale.Show()
+    End Sub
+
+    Private Sub TextBox6_TextChanged(sender As Object, e As EventArgs) Handles TextBox6.TextChanged
+        ConvertiEStampa(TextBox6.Text)
+    End Sub
+
 End Class

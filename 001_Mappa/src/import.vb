@@ -118,11 +118,11 @@ Module import
                 Else
 
                     ' Only the file name of the stored path is kept and looked up under qpath. For
-                    ' example, "C:\x\area.png" becomes qpath & "\area.png". TAGU on the loaded
-                    ' data is rewritten to this path.
+                    ' example, "C:\x\area.png" becomes Path.Combine(qpath, "area.png"). TAGU on the
+                    ' loaded data is rewritten to this path.
                     Dim nomefilepath = polygonData.TAGU
                     Dim nomefile = Path.GetFileName(nomefilepath)
-                    polygonData.TAGU = qpath & "\" & nomefile
+                    polygonData.TAGU = Path.Combine(qpath, nomefile)
 
 
                     ' When the image is not there, the polygon is not added at all, but its points

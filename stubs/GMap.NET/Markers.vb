@@ -18,17 +18,17 @@ Namespace GMap.NET.WindowsForms.Markers
     Public Class GMarkerGoogle
         Inherits GMapMarker
 
-        Private ReadOnly _colore As Color
+        Public ReadOnly Property Type As GMarkerGoogleType
 
         Public Sub New(p As PointLatLng, tipo As GMarkerGoogleType)
             MyBase.New(p)
-            _colore = Color.FromName(tipo.ToString().Split("_"c)(0))
+            Type = tipo
             Size = New Size(20, 32)
             Scarto = New Size(-10, -32)
         End Sub
 
         Public Overrides Sub OnRender(g As Graphics)
-            Using pennello As New SolidBrush(_colore)
+            Using pennello As New SolidBrush(Color.FromName(Type.ToString().Split("_"c)(0)))
                 g.FillPolygon(pennello, {New Point(-7, -18), New Point(7, -18), New Point(0, 0)})
                 g.FillEllipse(pennello, -10, -32, 20, 20)
             End Using
