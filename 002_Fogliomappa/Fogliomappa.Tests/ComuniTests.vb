@@ -2,9 +2,19 @@ Imports Foglio_mappa
 
 Public Class ComuniTests
 
-    <Fact>
-    Async Function ComuniDalCsv_OrdinatiConOgniColonnaAlSuoPosto() As Task
-        Dim comuni = Await New GeodatabaseManager().GetComuniItalianiAsync()
+    <Theory>
+    <InlineData("")>
+    <InlineData("it-IT")>
+    Async Function ComuniDalCsv_OrdinatiConOgniColonnaAlSuoPosto(cultura As String) As Task
+        ' Il CSV usa il punto decimale anche dove la virgola è il separatore della cultura corrente.
+        Dim prima = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo(cultura)
+        Dim comuni As List(Of ComuneData)
+        Try
+            comuni = Await New GeodatabaseManager().GetComuniItalianiAsync()
+        Finally
+            Globalization.CultureInfo.CurrentCulture = prima
+        End Try
 
         Dim righe = File.ReadAllLines(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "comuni_italia_principali.csv"))
         Assert.Equal(righe.Length - 1, comuni.Count)

@@ -2,8 +2,7 @@ Imports System.IO
 Imports GMap.NET.WindowsForms
 
 ''' <summary>
-''' Marker that draws an image file over a lat/lon box, placed relative to the marker's own local
-''' position.
+''' Marker that draws an image file over a lat/lon box, at the box's projected corners.
 ''' </summary>
 Public Class GMapCatastoFileMarker
     Inherits GMapMarker
@@ -48,9 +47,9 @@ Public Class GMapCatastoFileMarker
                     Dim bmpWms As Integer = CInt(psPixEst.X - psPixOrigine.X)
                     Dim bmpHms As Integer = CInt(psPixEst.Y - psPixOrigine.Y)
 
-                    ' Per posizionare l'immagine trascinandola insieme al marker nella libreria, devo fare la differenza proporzionale tra lo zero della mappa e questa posizione pixel.
-                    Dim ptImgX As Integer = CInt(psPixOrigine.X - Me.LocalPosition.X)
-                    Dim ptImgY As Integer = CInt(psPixOrigine.Y - Me.LocalPosition.Y)
+                    ' La grafica è in coordinate del controllo: l'immagine parte dall'angolo nord-ovest proiettato.
+                    Dim ptImgX As Integer = CInt(psPixOrigine.X)
+                    Dim ptImgY As Integer = CInt(psPixOrigine.Y)
 
                     g.DrawImage(img, ptImgX, ptImgY, bmpWms, bmpHms)
                 End Using

@@ -2,8 +2,8 @@ Imports System.IO
 Imports GMap.NET.WindowsForms
 
 ''' <summary>
-''' Draws an image file stretched over a lat/lon box, placed relative to the marker's own local
-''' position.
+''' Draws an image file stretched over a lat/lon box. Placement uses the projected corners directly,
+''' not the anchor position.
 ''' </summary>
 Public Class GMapCatastoFileOverlay
     Inherits GMapMarker
@@ -48,8 +48,7 @@ Public Class GMapCatastoFileOverlay
                     Dim diaMappario As Integer = CInt(pDX.X - pSX.X)
                     Dim alPixMapping As Integer = CInt(pDX.Y - pSX.Y)
 
-                    ' L'origine della grafica è sulla posizione locale dell'ancoraggio: l'angolo si sposta di tanto.
-                    g.DrawImage(img, CInt(pSX.X - LocalPosition.X), CInt(pSX.Y - LocalPosition.Y), diaMappario, alPixMapping)
+                    g.DrawImage(img, CInt(pSX.X), CInt(pSX.Y), diaMappario, alPixMapping)
                 End Using
             Catch ex As Exception
             End Try

@@ -25,8 +25,8 @@ Public Class GMapImageOverlay
     Public Overrides Sub OnRender(g As System.Drawing.Graphics)
         If OverlayImage Is Nothing OrElse _mapControl Is Nothing Then Exit Sub
 
-        Dim x As Integer = 0
-        Dim y As Integer = 0
+        Dim x As Integer = LocalPosition.X
+        Dim y As Integer = LocalPosition.Y
         Dim pLeft As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
         ' dx and dy are negative when EndPosition lies left of or above the anchor. Size takes
         ' their magnitudes, while DrawImage receives the signed values.

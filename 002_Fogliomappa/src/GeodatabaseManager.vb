@@ -35,8 +35,8 @@ Public Class GeodatabaseManager
                 If Not String.IsNullOrWhiteSpace(currentLine) Then
                     ' Fields are split on semicolons with no quote handling. Column order is name,
                     ' Belfiore, min lat, max lat, min lon, max lon. Rows under six fields are
-                    ' dropped silently. CDbl follows the current culture, and one unparsable
-                    ' coordinate aborts the whole load.
+                    ' dropped silently. Coordinates take a point decimal whatever the culture, and
+                    ' one unparsable coordinate aborts the whole load.
                     Dim campi As String() = currentLine.Split(";"c)
                     ' Verifichiamo di avere almeno le 6 colonne (Nome, Belfiore, latmin, latmax, lonmin, lonmax)
                     If campi.Length >= 6 Then
@@ -47,10 +47,10 @@ Public Class GeodatabaseManager
                         tempList.Add(New ComuneData With {
                         .Nome = campi(0).Trim(),
                         .CodiceBelfiore = campi(1).Trim(),
-                        .LatMin = CDbl(campi(2).Trim()),
-                        .LngMin = CDbl(campi(4).Trim()),
-                        .LatMax = CDbl(campi(3).Trim()),
-                        .LngMax = CDbl(campi(5).Trim())
+                        .LatMin = Double.Parse(campi(2).Trim(), Globalization.CultureInfo.InvariantCulture),
+                        .LngMin = Double.Parse(campi(4).Trim(), Globalization.CultureInfo.InvariantCulture),
+                        .LatMax = Double.Parse(campi(3).Trim(), Globalization.CultureInfo.InvariantCulture),
+                        .LngMax = Double.Parse(campi(5).Trim(), Globalization.CultureInfo.InvariantCulture)
                     })
                     End If
                 End If

@@ -28,11 +28,12 @@ Namespace GMap.NET.WindowsForms.Markers
         End Sub
 
         Public Overrides Sub OnRender(g As Graphics)
+            Dim x = LocalPosition.X, y = LocalPosition.Y
             Using pennello As New SolidBrush(Color.FromName(Type.ToString().Split("_"c)(0)))
-                g.FillPolygon(pennello, {New Point(-7, -18), New Point(7, -18), New Point(0, 0)})
-                g.FillEllipse(pennello, -10, -32, 20, 20)
+                g.FillPolygon(pennello, {New Point(x - 7, y - 18), New Point(x + 7, y - 18), LocalPosition})
+                g.FillEllipse(pennello, x - 10, y - 32, 20, 20)
             End Using
-            g.FillEllipse(Brushes.White, -4, -26, 8, 8)
+            g.FillEllipse(Brushes.White, x - 4, y - 26, 8, 8)
         End Sub
     End Class
 

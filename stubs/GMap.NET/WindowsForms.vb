@@ -140,14 +140,11 @@ Namespace GMap.NET.WindowsForms
                 Dim punti = percorso.Points.Select(AddressOf Control.FromLatLngToLocal).Select(Function(p) New Point(CInt(p.X), CInt(p.Y))).ToArray()
                 If percorso.Stroke IsNot Nothing AndAlso punti.Length > 1 Then g.DrawLines(percorso.Stroke, punti)
             Next
-            ' L'origine della grafica passa sulla posizione locale del marker, e torna com'era dopo.
+            ' Il marker disegna in coordinate del controllo, a partire dalla sua posizione locale.
             For Each marker In Markers
                 Dim locale = Control.FromLatLngToLocal(marker.Position)
                 marker.LocalPosition = New Point(CInt(locale.X), CInt(locale.Y))
-                Dim stato = g.Save()
-                g.TranslateTransform(marker.LocalPosition.X, marker.LocalPosition.Y)
                 marker.OnRender(g)
-                g.Restore(stato)
             Next
         End Sub
     End Class
