@@ -90,6 +90,7 @@ Public Class ConvertitoriTests
     <Fact>
     Sub GeoJsonInDxf_StratiInMetriDalCentro()
         Dim json = FileTemporaneo(".json", "{""type"":""FeatureCollection"",""features"":[" &
+            "{""geometry"":{""type"":""Polygon"",""coordinates"":[[[0,0],[0,0],[12.0,42.0],[0,0]]]},""properties"":{}}," &
             "{""geometry"":{""type"":""Point"",""coordinates"":[12.001,42.0]},""properties"":{""nome"":""P1""}}," &
             "{""geometry"":{""type"":""LineString"",""coordinates"":[[12.0,42.0],[12.002,42.0]]},""properties"":{}}," &
             "{""geometry"":{""type"":""Polygon"",""coordinates"":[[[12.0,42.001],[12.002,42.001],[12.001,42.002],[12.0,42.001]]]},""properties"":{""name"":""A""}}]}")
@@ -97,6 +98,9 @@ Public Class ConvertitoriTests
         SenzaMessaggi(Sub() dxf_converti(json, dxf))
 
         Dim tutte = Entita(dxf)
+        ' Le variabili stanno dentro HEADER: ogni SECTION ha il suo solo ENDSEC.
+        Assert.Equal("$PDSIZE", tutte.First()("9"))
+        Assert.Equal(tutte.Where(Function(e) e("0") = "SECTION").Count(), tutte.Where(Function(e) e("0") = "ENDSEC").Count())
         Dim numero = Function(e As Dictionary(Of String, String), codice As String) Double.Parse(e(codice), CultureInfo.InvariantCulture)
         Dim metriPerGrado = 6378137.0 * Math.PI / 180
         Dim punto = tutte.Single(Function(e) e("0") = "POINT")
@@ -121,12 +125,15 @@ Public Class ConvertitoriTests
 
     <Fact>
     Sub Wgs84InGaussBoaga_FusoDallaLongitudine()
+        ' Valori attesi entro un metro, con lo spostamento di datum Monte Mario - WGS84 dell'Italia peninsulare.
         Dim ovest = ConvertWgs84ToGaussBoaga(45.0, 9.0)
-        Assert.InRange(ovest.Item1, 1499000, 1501000)
-        Assert.InRange(ovest.Item2, 4900000, 5000000)
+        Assert.InRange(ovest.Item1, 1500026.5, 1500028.5)
+        Assert.InRange(ovest.Item2, 4982968.5, 4982970.5)
         Assert.InRange(ConvertWgs84ToGaussBoaga(42.0, 11.99).Item1, 1700000, 1800000)
         Assert.InRange(ConvertWgs84ToGaussBoaga(42.0, 12.0).Item1, 2200000, 2300000)
-        Assert.InRange(ConvertWgs84ToGaussBoaga(41.0, 15.0).Item1, 2499000, 2501000)
+        Dim est = ConvertWgs84ToGaussBoaga(41.0, 15.0)
+        Assert.InRange(est.Item1, 2520006.5, 2520008.5)
+        Assert.InRange(est.Item2, 4538763.8, 4538765.8)
     End Sub
 
 End Class

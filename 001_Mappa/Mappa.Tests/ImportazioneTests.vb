@@ -42,6 +42,24 @@ Public Class ImportazioneTests
     End Sub
 
     <Fact>
+    Sub ImmagineSovrapposta_DisegnataDallaSuaPosizione()
+        Dim mappa As New GMapControl With {.Size = New Size(200, 200), .BackColor = Color.White, .Zoom = 10, .Position = New PointLatLng(45.02, 8.98)}
+        Dim blu As New Bitmap(30, 30)
+        Using g = Graphics.FromImage(blu)
+            g.Clear(Color.Blue)
+        End Using
+        Dim strato As New GMapOverlay("immagine")
+        strato.Markers.Add(New GMapImageOverlay(New PointLatLng(45.05, 8.95), New PointLatLng(44.95, 9.05), blu, mappa))
+        mappa.Overlays.Add(strato)
+        Dim disegno As New Bitmap(200, 200)
+        mappa.DrawToBitmap(disegno, New Rectangle(0, 0, 200, 200))
+
+        Dim angolo = mappa.FromLatLngToLocal(New PointLatLng(45.05, 8.95))
+        Assert.Equal(Color.Blue.ToArgb(), disegno.GetPixel(CInt(angolo.X) + 3, CInt(angolo.Y) + 3).ToArgb())
+        Assert.Equal(Color.White.ToArgb(), disegno.GetPixel(CInt(angolo.X) - 3, CInt(angolo.Y) - 3).ToArgb())
+    End Sub
+
+    <Fact>
     Sub DatiMappa_FileMancanteLanciaEccezione()
         Assert.Throws(Of FileNotFoundException)(Sub() ImportaEDisegnaDatiMappa(FileTemporaneo(".json"), New GMapControl()))
     End Sub

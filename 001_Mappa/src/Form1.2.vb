@@ -43,8 +43,8 @@ Public Class GMapImageOverlay
         End If
 
 
-        Dim startX As Integer = 0
-        Dim startY As Integer = 0
+        Dim startX As Integer = LocalPosition.X
+        Dim startY As Integer = LocalPosition.Y
 
         Dim localEndPoint As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
 
@@ -163,9 +163,6 @@ Module GeoJsonToDxfConverter
                 writer.WriteLine("SECTION")
                 writer.WriteLine("2")
                 writer.WriteLine("HEADER")
-
-                writer.WriteLine("0")
-                writer.WriteLine("ENDSEC")
 
                 writer.WriteLine("9")
                 writer.WriteLine("$PDMODE")
@@ -545,7 +542,7 @@ Module GeoJsonToDxfConverter
                             Next
 
                             If validPoints < 2 Then
-                                Return
+                                Continue For
                             End If
 
                             ' Scrive il poligono nel file DXF usando LWPOLYLINE

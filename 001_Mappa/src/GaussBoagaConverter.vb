@@ -17,15 +17,16 @@ Module GaussBoagaConverter
         ' Per l'Italia si usano Fuso Ovest (Italy zone 1) e Fuso Est (Italy zone 2).
         Dim gaussBoagaWkt As String = ""
 
+        ' Il datum Monte Mario porta i parametri di Helmert verso WGS84 (TOWGS84, Italia peninsulare).
         ' Il fuso viene scelto in base alla longitudine: sotto i 12° E Fuso Ovest, altrimenti Fuso Est.
         If longitude < 12.0 Then ' Fuso Ovest
             ' West zone: central meridian 9°, false easting 1500000, so a point on 9° E gets an X
             ' of about 1500000 m. Longitude exactly 12.0 falls into the East zone.
-            gaussBoagaWkt = "PROJCS[""Monte Mario / Italy zone 1"",GEOGCS[""Monte Mario"",DATUM[""Monte_Mario"",SPHEROID[""International 1924"",6378388,297]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",0],PARAMETER[""central_meridian"",9],PARAMETER[""scale_factor"",0.9996],PARAMETER[""false_easting"",1500000],PARAMETER[""false_northing"",0],UNIT[""metre"",1]]"
+            gaussBoagaWkt = "PROJCS[""Monte Mario / Italy zone 1"",GEOGCS[""Monte Mario"",DATUM[""Monte_Mario"",SPHEROID[""International 1924"",6378388,297],TOWGS84[-104.1,-49.1,-9.9,0.971,-2.917,0.714,-11.68]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",0],PARAMETER[""central_meridian"",9],PARAMETER[""scale_factor"",0.9996],PARAMETER[""false_easting"",1500000],PARAMETER[""false_northing"",0],UNIT[""metre"",1]]"
         Else ' Fuso Est
-            ' East zone: central meridian 15°, false easting 2500000; X values near 2.5 million
+            ' East zone: central meridian 15°, false easting 2520000; X values near 2.5 million
             ' identify this zone.
-            gaussBoagaWkt = "PROJCS[""Monte Mario / Italy zone 2"",GEOGCS[""Monte Mario"",DATUM[""Monte_Mario"",SPHEROID[""International 1924"",6378388,297]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",0],PARAMETER[""central_meridian"",15],PARAMETER[""scale_factor"",0.9996],PARAMETER[""false_easting"",2500000],PARAMETER[""false_northing"",0],UNIT[""metre"",1]]"
+            gaussBoagaWkt = "PROJCS[""Monte Mario / Italy zone 2"",GEOGCS[""Monte Mario"",DATUM[""Monte_Mario"",SPHEROID[""International 1924"",6378388,297],TOWGS84[-104.1,-49.1,-9.9,0.971,-2.917,0.714,-11.68]],PRIMEM[""Greenwich"",0],UNIT[""degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""latitude_of_origin"",0],PARAMETER[""central_meridian"",15],PARAMETER[""scale_factor"",0.9996],PARAMETER[""false_easting"",2520000],PARAMETER[""false_northing"",0],UNIT[""metre"",1]]"
         End If
 
 

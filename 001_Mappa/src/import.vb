@@ -39,6 +39,10 @@ Module import
         If overlay IsNot Nothing Then
             overlay.Markers.Clear()
             overlay.Routes.Clear()
+            ' Le immagini dei poligoni con texture si rilasciano, e con loro i file che tengono bloccati.
+            For Each poligono As GMapTexturedPolygon In overlay.Polygons.OfType(Of GMapTexturedPolygon)()
+                poligono.TextureImage.Dispose()
+            Next
             overlay.Polygons.Clear()
             mappa.Overlays.Remove(overlay)
         End If
