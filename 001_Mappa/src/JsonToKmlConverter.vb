@@ -1,6 +1,6 @@
 Imports System.Xml
 Imports Newtonsoft.Json.Linq
-Module JsonToKmlConverte
+Module JsonToKmlConverter
 
 
     ''' <summary>

@@ -7,7 +7,7 @@ Imports Newtonsoft.Json.Linq
 Imports DotSpatial.Projections
 
 
-Module inporta_json
+Module importa_json
 
     ''' <summary>
     ''' Adds every Point, LineString and Polygon feature of a GeoJSON FeatureCollection to a new
