@@ -319,7 +319,6 @@ Module GeoJsonToDxfConverter
                     ' Ottiene il nome del punto/linea/poligono dalle proprietà
                     Dim name As String = Nothing
 
-                    ' MODIFICA: migliora la gestione dei nomi
                     If properties IsNot Nothing Then
                         ' The first key present wins, in the order name, nome, text, id. A key
                         ' that is present with a JSON null still wins and gives an empty name, so
@@ -493,7 +492,6 @@ Module GeoJsonToDxfConverter
                         Next
 
                     ElseIf geomType = "POLYGON" Then
-                        ' ===== INIZIO DELLA MODIFICA: GESTIONE POLIGONI =====
                         ' Coordinate per POLYGON è un array di array di coordinate (anello esterno e eventuali buchi)
                         ' La prima serie di coordinate è l'anello esterno, le successive sono i "buchi"
 

@@ -29,7 +29,6 @@ Module JsonToKmlConverter
                 writer.WriteString("Esportazione Elementi GMap")
                 writer.WriteEndElement()
 
-                ' --- NUOVA LOGICA ESTESA DI ESPORTAZIONE ---
                 Dim allFeatures As New List(Of JToken)()
                 TrovaElementiGeometrici(rootToken, allFeatures)
 
@@ -180,7 +179,6 @@ Module JsonToKmlConverter
                     End Select
                     writer.WriteEndElement() ' Placemark
                 Next
-                ' --- FINE NUOVA LOGICA ---
 
                 writer.WriteEndElement() ' Document
                 writer.WriteEndElement() ' kml

@@ -144,8 +144,6 @@ Public Class GpxConverter
                     lineCoordinates.Add(New List(Of Double) From {lon, lat})
                 Next
 
-                ' --- AGGIUNTA LOGICA MARKER INIZIO E FINE ---
-
                 ' Punto di Inizio (Primo elemento)
                 Dim firstPt = trkPoints.First()
                 Dim latStart As Double = Double.Parse(firstPt.Attribute("lat").Value, System.Globalization.CultureInfo.InvariantCulture)
@@ -178,8 +176,6 @@ Public Class GpxConverter
                     .description = "Marker tipo: GMap.NET.WindowsForms.Markers.GMarkerGoogle"
                 }
             })
-
-                ' --- FINE AGGIUNTA LOGICA MARKER ---
 
                 ' Aggiunta della Geometria LineString principale
                 geoJsonData.features.Add(New GMapFeature() With {

@@ -30,7 +30,7 @@ Module import
         ' Converti la stringa JSON in un oggetto MapDataExport
         Dim importedData As MapDataExport = JsonConvert.DeserializeObject(Of MapDataExport)(jsonString)
 
-        ' --- Inizio disegno sulla mappa (logica presa in prestito da DisplayFilteredData) ---
+        ' Disegno sulla mappa
         Dim overlay = mappa.Overlays.FirstOrDefault(Function(o) o.Id = "mioOverlay")
         mappa.HoldInvalidation = True
 
@@ -158,7 +158,6 @@ Module import
         End If
 
         mappa.Overlays.Add(temp_overlay)
-        ' --- Fine disegno ---
         If allPoints.Count > 0 Then
             ' Crea una rotta invisibile per lo zoom
             Dim zoomRoute As New GMapRoute(allPoints, "temp_zoom")

@@ -4,7 +4,7 @@ Imports System.IO
 Public Class GeodatabaseManager
 
     ''' <summary>
-    ''' METODO FONDAMENTALE AGGIORNATO: Legge il file comuni_italia_principali.csv
+    ''' Legge il file comuni_italia_principali.csv
     ''' e restituisce sia il nome ufficiale del comune che le sue precise vaste coordinate geografiche (bounding box)
     ''' direttamente integrate sul file CSV senza la necessità di connessione web o di SDF a tappa esterni.
     ''' </summary>
