@@ -43,9 +43,6 @@ Public Class GMapImageOverlay
         End If
 
 
-        Dim startX As Integer = LocalPosition.X
-        Dim startY As Integer = LocalPosition.Y
-
         Dim localEndPoint As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
 
         ' The pixel span is the end corner minus the marker's own local position. For example, a
@@ -58,7 +55,7 @@ Public Class GMapImageOverlay
         ' negative.
         Me.Size = New Size(Math.Abs(width), Math.Abs(height))
 
-        g.DrawImage(OverlayImage, startX, startY, width, height)
+        g.DrawImage(OverlayImage, LocalPosition.X, LocalPosition.Y, width, height)
 
     End Sub
 End Class
@@ -77,9 +74,7 @@ Module GeoJsonToDxfConverter
     ''' entities. Every exception is caught and shown in a message box, not rethrown. If the failure
     ''' happens after the writer opened, a partly written DXF can be left on disk.
     ''' </summary>
-    Sub dxf_converti(filej As String, fild As String)
-        Dim geoJsonFilePath As String = filej
-        Dim dxfFilePath As String = fild
+    Sub dxf_converti(geoJsonFilePath As String, dxfFilePath As String)
         Try
             ' Legge il file GeoJSON
             Dim geoJsonContent As String = File.ReadAllText(geoJsonFilePath)

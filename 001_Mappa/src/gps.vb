@@ -11,17 +11,15 @@ Module gps
     Public sifatto As Boolean
 
     ''' <summary>
-    ''' Reads the GPX at file0 and writes a KML to file1. Errors and empty input are reported in a
+    ''' Reads the GPX at percorsoGpx and writes a KML to percorsoKml. Errors and empty input are reported in a
     ''' message box and not rethrown, so sifatto is the only result signal.
     ''' </summary>
-    Public Sub convertgps(file0 As String, file1 As String)
-        Dim percorsoGpxModificato = file0
-        Dim percorsoKmlTemp = file1
+    Public Sub convertgps(percorsoGpx As String, percorsoKml As String)
         sifatto = False
 
         Try
 
-            Dim xdoc As XDocument = XDocument.Load(percorsoGpxModificato)
+            Dim xdoc As XDocument = XDocument.Load(percorsoGpx)
 
             ' Cerca sia trkpt che wpt
             Dim puntiRaw = xdoc.Descendants().
@@ -95,7 +93,7 @@ Module gps
             ))
 
             ' Save replaces any existing file at this path.
-            kmlDoc.Save(percorsoKmlTemp)
+            kmlDoc.Save(percorsoKml)
             MessageBox.Show("Conversione completata con successo! File KML pronto per Google Maps.", "Successo", MessageBoxButtons.OK, MessageBoxIcon.Information)
             ' Reached only after Save and the message returned without error.
             sifatto = True

@@ -107,7 +107,7 @@ Module import
                 ' An empty TAGU becomes "COLORE", which draws a plain green fill. Any other value
                 ' is taken as an image path.
                 If polygonData.TAGU = "" Then
-                    polygonData.TAGU = ("COLORE")
+                    polygonData.TAGU = "COLORE"
                 End If
 
                 If polygonData.TAGU = "COLORE" Or polygonData.TAGU = "" Then
@@ -124,8 +124,7 @@ Module import
                     ' Only the file name of the stored path is kept and looked up under qpath. For
                     ' example, "C:\x\area.png" becomes Path.Combine(qpath, "area.png"). TAGU on the
                     ' loaded data is rewritten to this path.
-                    Dim nomefilepath = polygonData.TAGU
-                    Dim nomefile = Path.GetFileName(nomefilepath)
+                    Dim nomefile = Path.GetFileName(polygonData.TAGU)
                     polygonData.TAGU = Path.Combine(qpath, nomefile)
 
 
@@ -148,7 +147,7 @@ Module import
                         Else
                             TexturedPolygon.Stroke = New Pen(Drawing.Color.BlueViolet, 2) ' Bordo blu-violetto con spessore 2
                         End If
-                        temp_overlay.Polygons.Add((TexturedPolygon))
+                        temp_overlay.Polygons.Add(TexturedPolygon)
 
                     End If
 

@@ -4,7 +4,6 @@ Imports GMap.NET.WindowsForms
 Imports GMap.NET.WindowsForms.Markers
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
-Imports DotSpatial.Projections
 
 
 Module importa_json

@@ -48,10 +48,7 @@ Public Class GMapCatastoFileMarker
                     Dim bmpHms As Integer = CInt(psPixEst.Y - psPixOrigine.Y)
 
                     ' La grafica è in coordinate del controllo: l'immagine parte dall'angolo nord-ovest proiettato.
-                    Dim ptImgX As Integer = CInt(psPixOrigine.X)
-                    Dim ptImgY As Integer = CInt(psPixOrigine.Y)
-
-                    g.DrawImage(img, ptImgX, ptImgY, bmpWms, bmpHms)
+                    g.DrawImage(img, CInt(psPixOrigine.X), CInt(psPixOrigine.Y), bmpWms, bmpHms)
                 End Using
             Catch e As Exception
 

@@ -25,8 +25,6 @@ Public Class GMapImageOverlay
     Public Overrides Sub OnRender(g As System.Drawing.Graphics)
         If OverlayImage Is Nothing OrElse _mapControl Is Nothing Then Exit Sub
 
-        Dim x As Integer = LocalPosition.X
-        Dim y As Integer = LocalPosition.Y
         Dim pLeft As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
         ' dx and dy are negative when EndPosition lies left of or above the anchor. Size takes
         ' their magnitudes, while DrawImage receives the signed values.
@@ -35,6 +33,6 @@ Public Class GMapImageOverlay
 
         ' FONDAMENTALE: Dimensiono il marker in modo che copra tutto il rettangolo spaziale!
         Me.Size = New Size(Math.Abs(dx), Math.Abs(dy))
-        g.DrawImage(OverlayImage, x, y, dx, dy)
+        g.DrawImage(OverlayImage, LocalPosition.X, LocalPosition.Y, dx, dy)
     End Sub
 End Class

@@ -1,4 +1,3 @@
-Imports System.Data
 Imports System.IO
 
 Public Class GeodatabaseManager
@@ -40,9 +39,6 @@ Public Class GeodatabaseManager
                     Dim campi As String() = currentLine.Split(";"c)
                     ' Verifichiamo di avere almeno le 6 colonne (Nome, Belfiore, latmin, latmax, lonmin, lonmax)
                     If campi.Length >= 6 Then
-                        ' Creiamo l'oggetto ListViewItem per la UI ma raccogliamo i dati nella lista
-                        Dim lvi As ListViewItem = New ListViewItem(campi(0).Trim())
-
                         ' Ipotizzando un formato standard per latitudini e longitudini (punto decimale negli oggetti con . )
                         tempList.Add(New ComuneData With {
                         .Nome = campi(0).Trim(),
