@@ -56,7 +56,7 @@ Module gps
             Next
 
             ' All tuples separated by spaces form the single LineString of the track.
-            Dim coordinataIniziale = String.Join(" ", coordinate)
+            Dim coordinateTracciato = String.Join(" ", coordinate)
             ' First and Last cannot fail here because the empty case has already returned. With
             ' one point, start and end markers coincide.
             Dim primoPunto = listaPunti.First()
@@ -82,7 +82,7 @@ Module gps
                     New XElement(ns + "Style", New XAttribute("id", "style_fine"), New XElement(ns + "IconStyle", New XElement(ns + "scale", "1.1"), New XElement(ns + "Icon", New XElement(ns + "href", "http://google.com")))),
                     New XElement(ns + "Folder", New XElement(ns + "name", "Percorsi"),
                         New XElement(ns + "Placemark", New XElement(ns + "name", "Tracciato"), New XElement(ns + "styleUrl", "#style_linea"),
-                            New XElement(ns + "LineString", New XElement(ns + "tessellate", "1"), New XElement(ns + "altitudeMode", "clampToGround"), New XElement(ns + "coordinates", coordinataIniziale))
+                            New XElement(ns + "LineString", New XElement(ns + "tessellate", "1"), New XElement(ns + "altitudeMode", "clampToGround"), New XElement(ns + "coordinates", coordinateTracciato))
                         )
                     ),
                     New XElement(ns + "Folder", New XElement(ns + "name", "Punti di Riferimento"),

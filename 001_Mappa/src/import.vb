@@ -48,8 +48,8 @@ Module import
         End If
 
         mappa.HoldInvalidation = False
-        ' Crea un overlay temporaneo per gli elementi caricati
-        Dim temp_overlay = New GMapOverlay("mioOverlay")
+        ' Crea il nuovo overlay per gli elementi caricati
+        Dim nuovoOverlay = New GMapOverlay("mioOverlay")
         Dim allPoints As New List(Of PointLatLng)()
 
         ' Carica Marker
@@ -70,7 +70,7 @@ Module import
                 newMarker.ToolTipText = markerData.Title
                 newMarker.ToolTipMode = MarkerTooltipMode.OnMouseOver
 
-                temp_overlay.Markers.Add(newMarker)
+                nuovoOverlay.Markers.Add(newMarker)
             Next
         End If
 
@@ -89,7 +89,7 @@ Module import
                 newRoute.Tag = routeData.Name
                 newRoute.IsHitTestVisible = True
                 newRoute.Stroke = New System.Drawing.Pen(System.Drawing.Color.Blue, 3)
-                temp_overlay.Routes.Add(newRoute)
+                nuovoOverlay.Routes.Add(newRoute)
             Next
         End If
 
@@ -118,7 +118,7 @@ Module import
                     newPolygon.Fill = New SolidBrush(Color.FromArgb(50, Color.Green))
 
                     newPolygon.Stroke = New Pen(Drawing.Color.Green, 2)
-                    temp_overlay.Polygons.Add(newPolygon)
+                    nuovoOverlay.Polygons.Add(newPolygon)
                 Else
 
                     ' Only the file name of the stored path is kept and looked up under qpath. For
@@ -147,7 +147,7 @@ Module import
                         Else
                             TexturedPolygon.Stroke = New Pen(Drawing.Color.BlueViolet, 2) ' Bordo blu-violetto con spessore 2
                         End If
-                        temp_overlay.Polygons.Add(TexturedPolygon)
+                        nuovoOverlay.Polygons.Add(TexturedPolygon)
 
                     End If
 
@@ -156,7 +156,7 @@ Module import
             Next
         End If
 
-        mappa.Overlays.Add(temp_overlay)
+        mappa.Overlays.Add(nuovoOverlay)
         If allPoints.Count > 0 Then
             ' Crea una rotta invisibile per lo zoom
             Dim zoomRoute As New GMapRoute(allPoints, "temp_zoom")

@@ -40,15 +40,15 @@ Public Class GMapCatastoFileMarker
                     Dim pointSud_Est As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMin, m_LonMax)
 
                     Dim psPixOrigine As GMap.NET.GPoint = Me.Overlay.Control.FromLatLngToLocal(pointNord_Ovest)
-                    Dim psPixEst As GMap.NET.GPoint = Me.Overlay.Control.FromLatLngToLocal(pointSud_Est)
+                    Dim psPixSudEst As GMap.NET.GPoint = Me.Overlay.Control.FromLatLngToLocal(pointSud_Est)
 
                     ' The pixel spans between the corners. For example, x 200 and x 520 give a
                     ' width of 320.
-                    Dim bmpWms As Integer = CInt(psPixEst.X - psPixOrigine.X)
-                    Dim bmpHms As Integer = CInt(psPixEst.Y - psPixOrigine.Y)
+                    Dim larghezzaPx As Integer = CInt(psPixSudEst.X - psPixOrigine.X)
+                    Dim altezzaPx As Integer = CInt(psPixSudEst.Y - psPixOrigine.Y)
 
                     ' La grafica è in coordinate del controllo: l'immagine parte dall'angolo nord-ovest proiettato.
-                    g.DrawImage(img, CInt(psPixOrigine.X), CInt(psPixOrigine.Y), bmpWms, bmpHms)
+                    g.DrawImage(img, CInt(psPixOrigine.X), CInt(psPixOrigine.Y), larghezzaPx, altezzaPx)
                 End Using
             Catch e As Exception
 

@@ -18,7 +18,7 @@ Public Class GMapCatastoFileOverlay
     ''' Costruttore 
     ''' </summary>
     Public Sub New(puntoAncoraggio As GMap.NET.PointLatLng, percorsoFile As String, latMin As Double, lonMin As Double, latMax As Double, lonMax As Double)
-        ' Usiamo il punto di origine del Bounding Box come Punto Ancoraggio per devenire il layer al sicuro.
+        ' Usiamo il punto di origine del Bounding Box come Punto Ancoraggio.
         MyBase.New(puntoAncoraggio)
         Me.m_PercorsoFile = percorsoFile
         Me.m_LatMin = latMin
@@ -28,7 +28,7 @@ Public Class GMapCatastoFileOverlay
     End Sub
 
     ''' <summary>
-    ''' In questo metodo usiamo proprio l'API FromLatLngToLocal per tradurre i vertici geografici reali nembri coordinate su schermo.
+    ''' In questo metodo usiamo proprio l'API FromLatLngToLocal per tradurre i vertici geografici reali in coordinate su schermo.
     ''' </summary>
     Public Overrides Sub OnRender(g As System.Drawing.Graphics)
         ' A missing file or an overlay without a control draws nothing. The file is reopened on
@@ -37,18 +37,18 @@ Public Class GMapCatastoFileOverlay
             ' Any error while loading or drawing is swallowed, which leaves the area blank.
             Try
                 Using img As System.Drawing.Image = System.Drawing.Image.FromFile(m_PercorsoFile)
-                    ' Proiettiamo gli angoli geografici della mappa in pixel locali di payout
-                    Dim puntoSxBasso As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMax, m_LonMin)
-                    Dim puntoDxAlto As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMin, m_LonMax)
+                    ' Proiettiamo gli angoli geografici della mappa in pixel locali
+                    Dim puntoSxAlto As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMax, m_LonMin)
+                    Dim puntoDxBasso As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMin, m_LonMax)
 
-                    Dim pSX As GMap.NET.GPoint = Overlay.Control.FromLatLngToLocal(puntoSxBasso)
-                    Dim pDX As GMap.NET.GPoint = Overlay.Control.FromLatLngToLocal(puntoDxAlto)
+                    Dim pSX As GMap.NET.GPoint = Overlay.Control.FromLatLngToLocal(puntoSxAlto)
+                    Dim pDX As GMap.NET.GPoint = Overlay.Control.FromLatLngToLocal(puntoDxBasso)
 
                     ' Misure reali dello spessore dell'immagine sul monitor
-                    Dim diaMappario As Integer = CInt(pDX.X - pSX.X)
-                    Dim alPixMapping As Integer = CInt(pDX.Y - pSX.Y)
+                    Dim larghezzaPx As Integer = CInt(pDX.X - pSX.X)
+                    Dim altezzaPx As Integer = CInt(pDX.Y - pSX.Y)
 
-                    g.DrawImage(img, CInt(pSX.X), CInt(pSX.Y), diaMappario, alPixMapping)
+                    g.DrawImage(img, CInt(pSX.X), CInt(pSX.Y), larghezzaPx, altezzaPx)
                 End Using
             Catch ex As Exception
             End Try

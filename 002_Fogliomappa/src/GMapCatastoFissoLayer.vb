@@ -40,18 +40,18 @@ Public Class GMapCatastoFissoLayer
                 ' per render keeps the file unlocked between frames.
                 Using img As System.Drawing.Image = System.Drawing.Image.FromFile(m_PercorsoFile)
                     ' Trasposizione dai coordinate Lat/Lon reali (basato sul formato salvato) in punti interfaccia (px)
-                    Dim puntoSxBasso As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMax, m_LonMin) ' in GMap.NET alto-sinistra corrisponde a Lat alta e Lon bassa 
-                    Dim puntoDxAlto As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMin, m_LonMax) ' basso-destra corrisponde a Lat bassa e Lon alta
+                    Dim puntoSxAlto As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMax, m_LonMin) ' in GMap.NET alto-sinistra corrisponde a Lat alta e Lon bassa 
+                    Dim puntoDxBasso As GMap.NET.PointLatLng = New GMap.NET.PointLatLng(m_LatMin, m_LonMax) ' basso-destra corrisponde a Lat bassa e Lon alta
 
-                    Dim pSX As GMap.NET.GPoint = Me.Control.FromLatLngToLocal(puntoSxBasso)
-                    Dim pDX As GMap.NET.GPoint = Me.Control.FromLatLngToLocal(puntoDxAlto)
+                    Dim pSX As GMap.NET.GPoint = Me.Control.FromLatLngToLocal(puntoSxAlto)
+                    Dim pDX As GMap.NET.GPoint = Me.Control.FromLatLngToLocal(puntoDxBasso)
 
                     ' Width and height span the NW to SE corners. For example, y 80 and y 260 give
                     ' a height of 180. Swapped bounds make them negative.
-                    Dim diaMappario As Integer = CInt(pDX.X - pSX.X)
-                    Dim alPixMapping As Integer = CInt(pDX.Y - pSX.Y)
+                    Dim larghezzaPx As Integer = CInt(pDX.X - pSX.X)
+                    Dim altezzaPx As Integer = CInt(pDX.Y - pSX.Y)
 
-                    g.DrawImage(img, CInt(pSX.X), CInt(pSX.Y), diaMappario, alPixMapping)
+                    g.DrawImage(img, CInt(pSX.X), CInt(pSX.Y), larghezzaPx, altezzaPx)
                 End Using
             Catch ex As Exception
             End Try

@@ -25,11 +25,11 @@ Public Class GMapImageOverlay
     Public Overrides Sub OnRender(g As System.Drawing.Graphics)
         If OverlayImage Is Nothing OrElse _mapControl Is Nothing Then Exit Sub
 
-        Dim pLeft As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
+        Dim pEnd As GMap.NET.GPoint = _mapControl.FromLatLngToLocal(EndPosition)
         ' dx and dy are negative when EndPosition lies left of or above the anchor. Size takes
         ' their magnitudes, while DrawImage receives the signed values.
-        Dim dx As Integer = CInt(pLeft.X) - LocalPosition.X
-        Dim dy As Integer = CInt(pLeft.Y) - LocalPosition.Y
+        Dim dx As Integer = CInt(pEnd.X) - LocalPosition.X
+        Dim dy As Integer = CInt(pEnd.Y) - LocalPosition.Y
 
         ' FONDAMENTALE: Dimensiono il marker in modo che copra tutto il rettangolo spaziale!
         Me.Size = New Size(Math.Abs(dx), Math.Abs(dy))

@@ -43,7 +43,7 @@ Public Class GMapTexturedPolygon
             pathRitaglio.AddPolygon(arrayPunti)
             g.SetClip(pathRitaglio)
 
-            ' Disegnamo l'immagine satellitare "rubata" facendola coincidere col rettangolo del poligono.
+            ' Disegnamo l'immagine facendola coincidere col rettangolo del poligono.
             ' Grazie al Clip sopra, verrà disegnato esclusivamente dentro il profilo del poligono!
             g.DrawImage(TextureImage, New Rectangle(minX, minY, blocLargh, blocAlt))
         End Using
